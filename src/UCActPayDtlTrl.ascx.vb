@@ -79,8 +79,7 @@ Partial Public Class UCActPayDtlTrl
     ''' <summary> 取得目前GridView控制項中的資料筆數。 </summary>
     Public ReadOnly Property GetGrid2Cnt() As Integer
         Get
-            Dim intCnt As Integer = 0
-            Return intCnt
+            Return 0
         End Get
     End Property
 
@@ -106,9 +105,8 @@ Partial Public Class UCActPayDtlTrl
         sqlParameter.Add(DB.ObbeNor.DAT.DataModule.actPayTrl.TableDBParameter.acmNo(parAcmNo))
         sqlParameter.Add(DB.ObbeNor.DAT.DataModule.actPayTrl.TableDBParameter.acpPayYear(SessionManager.Default_Year))
         sqlParameter.Add(DB.ObbeNor.DAT.DataModule.actPayTrl.TableDBParameter.acpPayNo(1))
-        Dim OutDT As DataTable = DB.ObbeNor.DAT.DAL.ActPayDtlTrl.GetSelectDT(SessionManager.Default_Year, _
-                                                                           , , , , strWhere, , sqlParameter)
-        Return OutDT
+        Return DB.ObbeNor.DAT.DAL.ActPayDtlTrl.GetSelectDT(SessionManager.Default_Year, _
+                                                         , , , , strWhere, , sqlParameter)
     End Function
 
     '***************************************************************************************
@@ -205,9 +203,6 @@ Partial Public Class UCActPayDtlTrl
     End Sub
 
     Public Sub TxtClear()
-        Dim objGridView As Web.UI.WebControls.GridView
-        objGridView = GV_actPayDtlTrl
-        objGridView = Nothing
         TBRowQty.Text = "1"
     End Sub
 
@@ -278,11 +273,8 @@ Partial Public Class UCActPayDtlTrl
         '處理
         '功能：將parDT中的資料顯示到面版中。
         '*****************************************
-        Dim objGridView As System.Web.UI.WebControls.GridView
-        objGridView = Me.GV_actPayDtlTrl
-        objGridView.DataSource = parDT
-        objGridView.DataBind()
-        objGridView = Nothing
+        GV_actPayDtlTrl.DataSource = parDT
+        GV_actPayDtlTrl.DataBind()
 
         SetDataToGridCtrl(GV_actPayDtlTrl, parDT, "ctl_")
         EmptyGridShowHeader(GV_actPayDtlTrl)
