@@ -322,11 +322,11 @@ Partial Public Class UCActPayDtlTrl
         End If
     End Sub
 
-    Private Function GetCtrlEnabled() As String
+    Private Function GetCtrlEnabled() As Boolean
         If strWorkStatus = "add" OrElse strWorkStatus = "edit" Then
-            Return "True"
+            Return True
         Else
-            Return "False"
+            Return False
         End If
     End Function
 
@@ -334,9 +334,8 @@ Partial Public Class UCActPayDtlTrl
     '程式區(表單資料檢查)****************************************************************
 
 
-    Private Function CheckAllInputData()
+    Private Function CheckAllInputData() As String
         Dim strMsgBug As String = ""
-        Dim intAllData As Integer = 0
         '**********************************************************************************
         '工作說明：
         '判斷資料是否有漏.
@@ -350,11 +349,10 @@ Partial Public Class UCActPayDtlTrl
         Else
             ' An empty grid returns this message instead of "OK", so SaveData refuses to write
             ' zero lines.
-            intAllData += 1
             strMsgBug &= "資料收集器並沒有收集到資料。"
         End If
 
-        If If(strMsgBug, "") = "" Then strMsgBug = "OK"
+        If strMsgBug = "" Then strMsgBug = "OK"
         Return strMsgBug
     End Function
 
