@@ -308,13 +308,13 @@ Partial Public Class UCActPayDtlTrl
     Private Sub GV_actPayDtlTrl_RowDataBound(sender As Object, e As GridViewRowEventArgs) Handles GV_actPayDtlTrl.RowDataBound
         If e.Row.RowType = DataControlRowType.DataRow Then
             For Each objGridCell As Control In e.Row.Controls
-                For Each objFiledCtrl As Control In objGridCell.Controls
-                    If TypeOf (objFiledCtrl) Is TextBox Then
+                For Each objFieldCtrl As Control In objGridCell.Controls
+                    If TypeOf (objFieldCtrl) Is TextBox Then
                         ' Row inputs are editable only in add or edit mode.
-                        CType(objFiledCtrl, TextBox).Enabled = GetCtrlEnabled()
+                        CType(objFieldCtrl, TextBox).Enabled = GetCtrlEnabled()
                     End If
-                    If TypeOf (objFiledCtrl) Is CheckBox Then
-                        CType(objFiledCtrl, CheckBox).Enabled = GetCtrlEnabled()
+                    If TypeOf (objFieldCtrl) Is CheckBox Then
+                        CType(objFieldCtrl, CheckBox).Enabled = GetCtrlEnabled()
                     End If
                 Next
             Next
