@@ -381,8 +381,8 @@ Partial Public Class UCActPayDtlTrl
     End Function
 
     Private Function UpdateDeleteData(Optional ByVal parTrans As SqlTransaction = Nothing) As String
-        Dim objSqlCn As SqlConnection
-        Dim objSqlCm As SqlCommand
+        Dim objSqlCn As SqlConnection = Nothing
+        Dim objSqlCm As SqlCommand = Nothing
         Dim bolCheckOpenCn As Boolean
         bolCheckOpenCn = CheckConnection(objSqlCm, parTrans, objSqlCn)
         Try
@@ -402,8 +402,8 @@ Partial Public Class UCActPayDtlTrl
     End Function
 
     Private Function UpdateEditData(Optional ByVal parTrans As SqlTransaction = Nothing) As String
-        Dim objSqlCn As SqlConnection
-        Dim objSqlCm As SqlCommand
+        Dim objSqlCn As SqlConnection = Nothing
+        Dim objSqlCm As SqlCommand = Nothing
         Dim bolCheckOpenCn As Boolean
         bolCheckOpenCn = CheckConnection(objSqlCm, parTrans, objSqlCn)
         Try
